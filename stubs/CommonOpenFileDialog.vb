@@ -4,7 +4,6 @@
 Namespace Microsoft.WindowsAPICodePack.Dialogs
 
     Public Enum CommonFileDialogResult
-        None = 0
         Ok = 1
         Cancel = 2
     End Enum
