@@ -56,6 +56,7 @@ Public Class ResizeImageLib
             If ext = ".JPG" OrElse ext = ".JPEG" OrElse ext = ".PNG" OrElse ext = ".BMP" OrElse ext = ".GIF" Then
 
                 '元ファイルをイメージとして取り込む
+                If Not orgImage Is Nothing Then orgImage.Dispose()
                 Using tmp As Image = Image.FromFile(targetFilePath)
                     ' Copying into a new Bitmap lets the Using block release the source file,
                     ' which Image.FromFile keeps open until disposal.
@@ -66,6 +67,8 @@ Public Class ResizeImageLib
                 CulculateSize(orgImage.Width, orgImage.Height)
 
                 '新しいイメージを作成する
+                If Not graphicsObj Is Nothing Then graphicsObj.Dispose()
+                If Not newImage Is Nothing Then newImage.Dispose()
                 newImage = New Bitmap(resizeWidth, resizeHeight)
 
                 '新しいイメージの描画オブジェクトを取得する

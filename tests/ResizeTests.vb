@@ -96,6 +96,12 @@ Public Class ResizeTests
             resizeLib.param.saveFormat = ResizeImageLib.formatPNG
             resizeLib.param.resizeMethod = ResizeImageLib.method7_高品質バイキュービック法
             resizeLib.ResizeImage(Path.Combine(readFrom, "small.gif"))
+
+            ' A second call on the same instance releases the images of the first one.
+            Dim field = GetType(ResizeImageLib).GetField("newImage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim firstImage As Image = CType(field.GetValue(resizeLib), Image)
+            resizeLib.ResizeImage(Path.Combine(readFrom, "small.gif"))
+            Assert.Throws(Of ArgumentException)(Function() firstImage.Width)
         End Using
 
         AssertImage("small.png", 125, 100, ImageFormat.Png)
