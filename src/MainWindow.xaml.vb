@@ -125,7 +125,7 @@ Public Class MainWindow
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub ReadTo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ReadFrom_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'フォルダー指定ダイアログを表示
         vm.ReadFrom = CommonLib.Show_FolderSelectDialog(vm.ReadFrom)
     End Sub
