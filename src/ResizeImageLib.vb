@@ -48,8 +48,6 @@ Public Class ResizeImageLib
     ''' <param name="targetFilePath"></param>
     ''' <remarks></remarks>
     Public Sub ResizeImage(ByVal targetFilePath As String)
-        Dim fileNames As New List(Of String)
-
         Try
             ' Upper-casing makes the extension check case-insensitive, so ".Jpg" is accepted too.
             Dim ext As String = Path.GetExtension(targetFilePath).ToUpper
@@ -130,8 +128,8 @@ Public Class ResizeImageLib
             End If
 
             '幅と高さをアップデートする
-            resizeWidth = Convert.ToInt32(CDec(orgWidth) * resizeParcent)
-            resizeHeight = Convert.ToInt32(CDec(orgHeight) * resizeParcent)
+            resizeWidth = Convert.ToInt32(orgWidth * resizeParcent)
+            resizeHeight = Convert.ToInt32(orgHeight * resizeParcent)
 
         Catch ex As Exception
             Throw ex
